@@ -90,8 +90,8 @@ Public Class CLI
                         CFG.SrcPath = IO.Path.GetFullPath(s.Substring(0, s.Length - CFG.SrcPattern.Length))
                     End If
 
-                    If Not CFG.SrcPath.EndsWith("\") Then
-                        CFG.SrcPath &= "\"
+                    If Not CFG.SrcPath.EndsWith(IO.Path.DirectorySeparatorChar) Then
+                        CFG.SrcPath &= IO.Path.DirectorySeparatorChar
                     End If
 
                     If Not System.IO.Directory.Exists(CFG.SrcPath) Then

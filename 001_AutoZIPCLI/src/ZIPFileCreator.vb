@@ -1,6 +1,6 @@
 Imports System
 Imports System.IO
-Imports ICSharpCode.SharpZipLib.Checksums
+Imports ICSharpCode.SharpZipLib.Checksum
 Imports ICSharpCode.SharpZipLib.Zip
 
 
@@ -67,7 +67,7 @@ Public Class ZIPFileCreator
 
 					' Write the buffer
 					zipOut.Write(buffer, 0, Count)
-					crc.Update(buffer, 0, Count)
+					crc.Update(New ArraySegment(Of Byte)(buffer, 0, Count))
 
 					TotalProcessed += Count
 					RaiseEvent CompressionProgress(SourceFile, TotalProcessed, TotalSize)

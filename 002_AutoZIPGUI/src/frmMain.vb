@@ -5,7 +5,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices.Marshal
 
 Partial Friend Class frmMain
-    Private Progr As frmProgress
+    Private progress As New frmProgress
 
     Public Sub New()
         MyBase.New()
@@ -46,10 +46,10 @@ Partial Friend Class frmMain
     End Sub
     Private Sub CheckPaths()
         'aggiunge la barra finale, se mancante
-        If Not lblSrcPath.Text.EndsWith("\") Then lblSrcPath.Text &= "\"
+        If Not lblSrcPath.Text.EndsWith(Path.DirectorySeparatorChar) Then lblSrcPath.Text &= Path.DirectorySeparatorChar
         ' Changing the text fires TextChanged again, so the list is reloaded and the settings are
         ' saved.
-        If Not lblDestPath.Text.EndsWith("\") Then lblDestPath.Text &= "\"
+        If Not lblDestPath.Text.EndsWith(Path.DirectorySeparatorChar) Then lblDestPath.Text &= Path.DirectorySeparatorChar
     End Sub
     Private Sub GO(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdGO.Click
         Try

@@ -1,0 +1,17 @@
+Partial Public Class AboutBox
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        lblNameAndVersion.Text = GetNameAndVersion()
+        lblWWW.Text = kWWW
+        lblSupport.Text = kSupportEMailName & " <" & kSupportEMail & ">"
+    End Sub
+
+    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
+        Me.Close()
+    End Sub
+End Class
