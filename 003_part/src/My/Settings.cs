@@ -1,0 +1,15 @@
+namespace GalroVia.H264LevelEditor.My
+{
+    /// <summary>
+    /// The program's settings; it has none yet.
+    /// </summary>
+    internal sealed partial class MySettings : global::System.Configuration.ApplicationSettingsBase
+    {
+        private static MySettings defaultInstance = (MySettings)global::System.Configuration.ApplicationSettingsBase.Synchronized(new MySettings());
+
+        public static MySettings Default
+        {
+            get { return defaultInstance; }
+        }
+    }
+}
