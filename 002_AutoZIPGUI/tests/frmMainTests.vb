@@ -9,6 +9,9 @@ Public Class frmMainTests
     Private ReadOnly src As String = Path.Combine(root, "src") & Path.DirectorySeparatorChar
     Private ReadOnly dst As String = Path.Combine(root, "dst") & Path.DirectorySeparatorChar
     Private ReadOnly form As frmMain
+    ' The user's own settings, put back when the test ends.
+    Private ReadOnly saved() As String = {GetSetting("AutoZIPGUI", "General", "LastSrcPath", "c:\"),
+        GetSetting("AutoZIPGUI", "General", "LastDestPath", "c:\"), GetSetting("AutoZIPGUI", "General", "LastPattern", "*.BAK")}
 
     Public Sub New()
         Directory.CreateDirectory(src)
@@ -97,5 +100,8 @@ Public Class frmMainTests
     Public Sub Dispose() Implements IDisposable.Dispose
         form.Dispose()
         Directory.Delete(root, True)
+        SaveSetting("AutoZIPGUI", "General", "LastSrcPath", saved(0))
+        SaveSetting("AutoZIPGUI", "General", "LastDestPath", saved(1))
+        SaveSetting("AutoZIPGUI", "General", "LastPattern", saved(2))
     End Sub
 End Class
