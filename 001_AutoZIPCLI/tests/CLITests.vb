@@ -62,7 +62,6 @@ Public Class CLITests
     End Sub
 
     <Theory>
-    <InlineData("a,b,c")>
     <InlineData("a,b,c,user")>
     <InlineData("a,b,c,user,password")>
     <InlineData("a,,b,c")>

@@ -174,7 +174,7 @@ Partial Friend Class frmMain
         If dlg.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
         If sender Is lblSrcPath Then
-            ' The selected path has no trailing backslash. CheckPaths adds it before compression.
+            ' The selected path has no trailing separator. CheckPaths adds it before compression.
             lblSrcPath.Text = dlg.SelectedPath
         Else
             lblDestPath.Text = dlg.SelectedPath
