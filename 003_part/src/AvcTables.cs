@@ -1,3 +1,6 @@
+using System;
+using System.Collections.Generic;
+
 namespace GalroVia.H264LevelEditor
 {
     /// <summary>
@@ -50,11 +53,29 @@ namespace GalroVia.H264LevelEditor
         /// </summary>
         internal static readonly byte[] ii = { 0x27, 0x47, 0x67, 0x01 };
 
+        private static readonly Dictionary<AVCProfilesEnum, byte[][]> codes = new Dictionary<AVCProfilesEnum, byte[][]>();
+
+        static AvcTables()
+        {
+            foreach (AVCProfilesEnum profile in Enum.GetValues(typeof(AVCProfilesEnum)))
+            {
+                codes.Add(profile, Codes(profile));
+            }
+        }
+
         /// <summary>
         /// The profile's {profile_idc, constraint_set flags} pairs, the one with no flags first.
-        /// The flags are constraint_set0 to constraint_set5 in the top six bits.
+        /// Scan asks for them at every candidate byte, so they are built once.
         /// </summary>
         internal static byte[][] ip(AVCProfilesEnum profile)
+        {
+            return codes[profile];
+        }
+
+        /// <summary>
+        /// The flags are constraint_set0 to constraint_set5 in the top six bits.
+        /// </summary>
+        private static byte[][] Codes(AVCProfilesEnum profile)
         {
             byte idc = (byte)profile;
             switch (profile)
