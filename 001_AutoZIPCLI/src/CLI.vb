@@ -86,8 +86,8 @@ Public Class CLI
                         ' A single file
                         CFG.SrcPattern = IO.Path.GetFileName(s)
                         ' Cuts the file name off the given path, e.g. "C:\data\a.txt" leaves
-                        ' "C:\data\".
-                        CFG.SrcPath = IO.Path.GetFullPath(s.Substring(0, s.Length - CFG.SrcPattern.Length))
+                        ' "C:\data\", and a bare name such as "a.txt" leaves the working folder.
+                        CFG.SrcPath = IO.Path.GetFullPath(IO.Path.Combine(".", s.Substring(0, s.Length - CFG.SrcPattern.Length)))
                     End If
 
                     If Not CFG.SrcPath.EndsWith(IO.Path.DirectorySeparatorChar) Then
@@ -209,7 +209,7 @@ Public Class CLI
 #Region "Events"
 
     Private Sub CompressionStart(ByVal filename As String, ByVal totalSize As Long)
-        LOG.Log(filename)
+        LOG.Log("{0}", filename)
     End Sub
 
     Private Sub CompressionProgress(ByVal currentSourceFile As String, ByVal size As Long, ByVal totalSize As Long)

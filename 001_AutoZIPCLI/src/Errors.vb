@@ -9,7 +9,7 @@ Public Class Errors
     ''' </summary>
     Public Shared Sub ErrorMessage(ByVal Message As String)
 
-        Common.LOG.LogError(Message)
+        Common.LOG.LogError("{0}", Message)
 
         Environment.[Exit](255)
     End Sub

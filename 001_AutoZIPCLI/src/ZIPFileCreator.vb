@@ -29,6 +29,7 @@ Public Class ZIPFileCreator
 
 	Function CreateZipFile(ByVal SourceFiles As String(), ByVal ZipFileName As String) As Boolean
 		Dim strmOut As FileStream = Nothing
+		Dim strmFile As Stream = Nothing
 		Try
 			strmOut = File.Create(ZipFileName)
 
@@ -54,7 +55,7 @@ Public Class ZIPFileCreator
 				'A new Entry for each file
 				Dim entry As New ZipEntry(Path.GetFileName(SourceFile))
 				zipOut.PutNextEntry(entry)
-				Dim strmFile As Stream = File.OpenRead(SourceFile)
+				strmFile = File.OpenRead(SourceFile)
 				Dim Count As Integer = 0
 
 				' Read up to 200000 bytes at a time
@@ -117,6 +118,7 @@ Public Class ZIPFileCreator
 			'An exception occured during the zip creation process
 			'we must delete the zip file (and stream) if it exists and report the error
 			Try
+				If strmFile IsNot Nothing Then strmFile.Close()
 				' If File.Create failed, strmOut is Nothing; that exception is swallowed and the
 				' original error is still reported.
 				If strmOut.CanWrite Then strmOut.Close()

@@ -34,6 +34,11 @@ Public Class CLITests
         Using w As New CliWorkFolder
             w.Run("-s src/*.txt -d dst")
             Assert.Equal({w.Dest("a.txt.zip")}, Directory.GetFiles(w.Dest("")))
+            ' A bare name is looked up in the working folder; braces in it are no format items.
+            File.WriteAllText(Path.Combine(w.Root, "r{1}.txt"), "here")
+            w.Run("-s r{1}.txt -d dst")
+            Assert.Equal(0, w.ExitCode)
+            Assert.True(File.Exists(w.Dest("r{1}.txt.zip")))
         End Using
     End Sub
 
@@ -58,6 +63,18 @@ Public Class CLITests
             Assert.Contains("ERROR: " & message, w.Run(args))
             Assert.Empty(Directory.GetFiles(w.Dest("")))
             Assert.Single(Directory.GetFiles(w.Src(""), "*.zip"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RuntimeErrorIsReportedWithItsCauseAndExits255()
+        Using w As New CliWorkFolder
+            File.WriteAllText(w.Src("x{1}.txt"), "x")
+            Directory.CreateDirectory(w.Dest("x{1}.txt.zip"))
+            Dim output As String = w.Run("-s src/x{1}.txt -d dst")
+            Assert.Equal(255, w.ExitCode)
+            Assert.Contains("UnauthorizedAccessException", output)
+            Assert.Contains("x{1}.txt.zip", output)
         End Using
     End Sub
 

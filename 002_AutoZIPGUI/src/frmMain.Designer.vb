@@ -6,6 +6,9 @@ Partial Friend Class frmMain
 
     'Form overrides dispose.
     Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
+        If Disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
         MyBase.Dispose(Disposing)
     End Sub
 

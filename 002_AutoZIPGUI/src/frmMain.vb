@@ -162,23 +162,24 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub cmdBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblSrcPath.Click, lblDestPath.Click
-        Dim dlg As New FolderBrowserDialog
+        Using dlg As New FolderBrowserDialog
 
-        dlg.Description = "Select folder..."
-        If sender Is lblSrcPath Then
-            dlg.SelectedPath = lblSrcPath.Text
-        Else
-            dlg.SelectedPath = lblDestPath.Text
-        End If
+            dlg.Description = "Select folder..."
+            If sender Is lblSrcPath Then
+                dlg.SelectedPath = lblSrcPath.Text
+            Else
+                dlg.SelectedPath = lblDestPath.Text
+            End If
 
-        If dlg.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+            If dlg.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
-        If sender Is lblSrcPath Then
-            ' The selected path has no trailing separator. CheckPaths adds it before compression.
-            lblSrcPath.Text = dlg.SelectedPath
-        Else
-            lblDestPath.Text = dlg.SelectedPath
-        End If
+            If sender Is lblSrcPath Then
+                ' The selected path has no trailing separator. CheckPaths adds it before compression.
+                lblSrcPath.Text = dlg.SelectedPath
+            Else
+                lblDestPath.Text = dlg.SelectedPath
+            End If
+        End Using
     End Sub
 
     Private Sub lblSrcPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblSrcPath.TextChanged
@@ -223,11 +224,12 @@ Partial Friend Class frmMain
 
     Private Sub CompressionStart(ByVal filename As String, ByVal totalSize As Long)
         progress.lblMessaggio.Text = filename
-        progress.MaxValue = CInt(totalSize)
+        ' Sizes past Integer.MaxValue are scaled down by a whole factor, the same for the value.
+        progress.MaxValue = CInt(totalSize \ (totalSize \ Integer.MaxValue + 1))
         progress.Value = 0
     End Sub
     Private Sub CompressionProgress(ByVal currentSourceFile As String, ByVal size As Long, ByVal totalSize As Long)
-        progress.Value = CInt(size)
+        progress.Value = CInt(size \ (totalSize \ Integer.MaxValue + 1))
     End Sub
     Private Sub CompressionCompleted(ByVal filename As String)
     End Sub
@@ -236,5 +238,6 @@ Partial Friend Class frmMain
         Dim box As New AboutBox
         box.StartPosition = FormStartPosition.CenterScreen
         box.ShowDialog()
+        box.Dispose()
     End Sub
 End Class

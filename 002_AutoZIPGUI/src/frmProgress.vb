@@ -46,11 +46,11 @@ Partial Public Class frmProgress
         Set(ByVal Value As Integer)
             ' ProgressBar throws if Value falls outside Minimum..Maximum.
             Me.PB.Value = Value
-            If Me.PB.Maximum > 0 Then
-                ' For example, 50 of 200 shows "AutoZIP - 25%".
-                MyBase.Text = "AutoZIP - " & (Value / Me.PB.Maximum).ToString("0%")
+            If Me.PB.Maximum > Me.PB.Minimum Then
+                ' For example, 50 of 0..200 shows "AutoZIP - 25%", and 150 of 100..300 too.
+                MyBase.Text = "AutoZIP - " & ((Value - Me.PB.Minimum) / (Me.PB.Maximum - Me.PB.Minimum)).ToString("0%")
             Else
-                ' This avoids dividing by a zero Maximum.
+                ' This avoids dividing by an empty range.
                 MyBase.Text = "AutoZIP - 100%"
             End If
 

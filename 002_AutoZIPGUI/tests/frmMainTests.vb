@@ -69,6 +69,15 @@ Public Class frmMainTests
     End Sub
 
     <Fact>
+    Public Sub ProgressFollowsASourcePastTwoGigabytes()
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(frmMain).GetMethod("CompressionStart", flags).Invoke(form, New Object() {dst & "db.bak.zip", 3000000000L})
+        GetType(frmMain).GetMethod("CompressionProgress", flags).Invoke(form, New Object() {src & "db.bak", 1500000000L, 3000000000L})
+        Dim progress As Form = DirectCast(GetType(frmMain).GetField("progress", flags).GetValue(form), Form)
+        Assert.Equal("AutoZIP - 50%", progress.Text)
+    End Sub
+
+    <Fact>
     Public Sub InfoOpensTheAboutBoxAndOkClosesIt()
         Dim seen As String = Nothing
         Dim timer As New Timer With {.Interval = 200}

@@ -24,7 +24,10 @@ public sealed class FileAndConsoleLogger : ILogger
 		try
 		{
 			// The second argument true appends to an existing file instead of overwriting it.
-			writer = new StreamWriter(fileName, true);
+			StreamWriter opened = new StreamWriter(fileName, true);
+			// A log already open is closed only once the new one is open.
+			Close();
+			writer = opened;
 		}
 		catch (Exception)
 		{

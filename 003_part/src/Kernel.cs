@@ -61,7 +61,7 @@ internal sealed partial class EditRunner
             ResourceStrings.ey(-117613094), ResourceStrings.ey(-117613115), ResourceStrings.ey(-117613072),
             ResourceStrings.ey(-117613061), ResourceStrings.ey(-117613074), ResourceStrings.ey(-117613153),
             ResourceStrings.ey(-117613171), ResourceStrings.ey(-117613086), ResourceStrings.ey(-117613121),
-            ResourceStrings.ey(-117613482), ResourceStrings.ey(-117613456) });
+            ResourceStrings.ey(-117613482), ResourceStrings.ey(-117613456), ResourceStrings.ey(-117616373) });
         // This is a whitelist. Any option read later must also be listed here, or passing it is
         // rejected as unknown.
         if (unknownArguments.Length > 0)
@@ -83,8 +83,12 @@ internal sealed partial class EditRunner
             try
             {
                 // Enum.Parse without ignoreCase matches member names case-sensitively. It also
-                // accepts numeric strings.
+                // accepts numeric strings, so a number that names no action is refused here.
                 action = (ActionEnum)Enum.Parse(typeof(ActionEnum), value);
+                if (!Enum.IsDefined(typeof(ActionEnum), action))
+                {
+                    throw new ArgumentException(value);
+                }
             }
             catch (Exception)
             {

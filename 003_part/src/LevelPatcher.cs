@@ -334,9 +334,8 @@ internal sealed class LevelPatcher
             // 修改数据
             foreach (var block in this.blocks.Values)
             {
-                // Every block gets the first code of the profile recorded last during Scan,
-                // followed by the new level.
-                Array.Copy(AvcTables.ip(this.profile)[0], 0, block, 0, 2);
+                // Only the level changes; each block keeps the profile and constraint bytes it
+                // was found with.
                 block[2] = (byte)newLevel;
             }
             //修改文件（保存原文件时间）

@@ -23,11 +23,13 @@ public sealed class EditorTests : IDisposable
         Directory.Delete(folder, true);
     }
 
-    private byte[] WriteClip(byte avcCLevel)
+    private byte[] WriteClip(byte avcCLevel, byte avcCProfile = 0x64, byte avcCFlags = 0x00)
     {
         byte[] data = new byte[64];
         sps.CopyTo(data, 0);
         avcC.CopyTo(data, 32);
+        data[33] = avcCProfile;
+        data[34] = avcCFlags;
         data[35] = avcCLevel;
         File.WriteAllBytes(clip, data);
         File.SetLastWriteTime(clip, new DateTime(2020, 1, 2, 3, 4, 6));
@@ -72,15 +74,19 @@ public sealed class EditorTests : IDisposable
         Assert.Equal(data, File.ReadAllBytes(clip));
     }
 
-    [Fact]
-    public void WriteLevelRewritesEveryFoundLevelAndKeepsTheTime()
+    // The avcC record's profile and constraint bytes stay as they are, also where they differ
+    // from the SPS's.
+    [Theory]
+    [InlineData(0x64, 0x00, AVCProfilesEnum.High)]
+    [InlineData(0x4D, 0x40, AVCProfilesEnum.Main)]
+    public void WriteLevelRewritesEveryFoundLevelAndKeepsTheTime(byte avcCProfile, byte avcCFlags, AVCProfilesEnum lastProfile)
     {
-        byte[] data = WriteClip(0x29);
+        byte[] data = WriteClip(0x29, avcCProfile, avcCFlags);
         LevelPatcher patcher = Prepared(clip);
         Assert.True(patcher.Scan());
         Assert.Equal(2, patcher.MatchCount());
         Assert.Equal(AVCLevelsEnum.Level41, patcher.FoundLevel());
-        Assert.Equal(AVCProfilesEnum.High, patcher.FoundProfile());
+        Assert.Equal(lastProfile, patcher.FoundProfile());
 
         Assert.True(patcher.WriteLevel(AVCLevelsEnum.Level51, true));
         data[7] = data[35] = 0x33;
