@@ -48,7 +48,7 @@ namespace GalroVia.H264LevelEditor
         /// <summary>
         /// The number of arguments, the program's path left out.
         /// </summary>
-        public int fz()
+        public int Count()
         {
             return this.count;
         }
@@ -56,7 +56,7 @@ namespace GalroVia.H264LevelEditor
         /// <summary>
         /// Whether the switch was given.
         /// </summary>
-        public bool fv(string name)
+        public bool IsSwitchPresent(string name)
         {
             return this.switches.ContainsKey(this.Key(name));
         }
@@ -64,16 +64,16 @@ namespace GalroVia.H264LevelEditor
         /// <summary>
         /// Whether any of the switches was given.
         /// </summary>
-        public bool fw(string[] names)
+        public bool IsAnySwitchPresent(string[] names)
         {
-            return Array.Exists(names, this.fv);
+            return Array.Exists(names, this.IsSwitchPresent);
         }
 
         /// <summary>
         /// The switch's value converted to T; defaultValue when the switch is missing, or when it
         /// was given without a value unless allowEmpty is set.
         /// </summary>
-        public T fy<T>(string name, T defaultValue, bool allowEmpty)
+        public T GetSwitchValue<T>(string name, T defaultValue, bool allowEmpty)
         {
             string value;
             if (!this.switches.TryGetValue(this.Key(name), out value) || (string.IsNullOrEmpty(value) && !allowEmpty))
@@ -86,7 +86,7 @@ namespace GalroVia.H264LevelEditor
         /// <summary>
         /// The switches given that are not among known.
         /// </summary>
-        public string[] fu(string[] known)
+        public string[] GetUnknownSwitches(string[] known)
         {
             List<string> unknown = new List<string>(this.switches.Keys);
             unknown.RemoveAll(name => Array.Exists(known, k => this.Key(k) == name));

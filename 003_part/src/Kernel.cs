@@ -39,7 +39,7 @@ internal sealed partial class EditRunner
     {
         string value;
         // 输出帮助信息
-        if (Arguments.fz() == 0 || Arguments.fw(new string[] { ResourceStrings.ey(-117613094), ResourceStrings.ey(-117613115), ResourceStrings.ey(-117613072), ResourceStrings.ey(-117613061) }))
+        if (Arguments.Count() == 0 || Arguments.IsAnySwitchPresent(new string[] { ResourceStrings.ey(-117613094), ResourceStrings.ey(-117613115), ResourceStrings.ey(-117613072), ResourceStrings.ey(-117613061) }))
         {
             // Help mode returns before the log option is read, so help text only reaches the
             // console.
@@ -48,7 +48,7 @@ internal sealed partial class EditRunner
             return ExitCode.Success;
         }
         // 打开日志文件
-        value = Arguments.fy<string>(ResourceStrings.ey(-117613086), string.Empty, true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613086), string.Empty, true);
         // The log is opened before LogVersion so the version header is also written to the log
         // file.
         if (!string.IsNullOrEmpty(value))
@@ -57,7 +57,7 @@ internal sealed partial class EditRunner
         }
         LogVersion();
         // 检查无效参数
-        string[] unknownArguments = Arguments.fu(new string[] {
+        string[] unknownArguments = Arguments.GetUnknownSwitches(new string[] {
             ResourceStrings.ey(-117613094), ResourceStrings.ey(-117613115), ResourceStrings.ey(-117613072),
             ResourceStrings.ey(-117613061), ResourceStrings.ey(-117613074), ResourceStrings.ey(-117613153),
             ResourceStrings.ey(-117613171), ResourceStrings.ey(-117613086), ResourceStrings.ey(-117613121),
@@ -71,7 +71,7 @@ internal sealed partial class EditRunner
             return ExitCode.InvalidArgument;
         }
         // 获取操作类型
-        value = Arguments.fy<string>(ResourceStrings.ey(-117613074), string.Empty, true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613074), string.Empty, true);
         ActionEnum action;
         if (string.IsNullOrEmpty(value))
         {
@@ -98,7 +98,7 @@ internal sealed partial class EditRunner
             }
         }
         // 获取输入流文件名
-        value = Arguments.fy<string>(ResourceStrings.ey(-117613153), string.Empty, true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613153), string.Empty, true);
         if (string.IsNullOrEmpty(value))
         {
             LogError(ResourceStrings.ey(-117613429), new object[0]);
@@ -147,7 +147,7 @@ internal sealed partial class EditRunner
     private static ExitCode ChangeFiles(string[] files)
     {
         // 获取等级代码
-        string levelCode = Arguments.fy<string>(ResourceStrings.ey(-117613171), string.Empty, true);
+        string levelCode = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613171), string.Empty, true);
         AVCLevelsEnum level;
         if (string.IsNullOrEmpty(levelCode))
         {
@@ -172,7 +172,7 @@ internal sealed partial class EditRunner
             }
         }
         // 获取最多修改位置数
-        string value = Arguments.fy<string>(ResourceStrings.ey(-117613121), ResourceStrings.ey(-117612634), true);
+        string value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613121), ResourceStrings.ey(-117612634), true);
         int maxMatches;
         // The match limit must be between 1 and 10 inclusive. When the option is absent, a default
         // from the resource strings is used.
@@ -182,7 +182,7 @@ internal sealed partial class EditRunner
             return ExitCode.InvalidArgument;
         }
         // 获取读取数据大小上限（MB）
-        value = Arguments.fy<string>(ResourceStrings.ey(-117613482), ResourceStrings.ey(-117612948), true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613482), ResourceStrings.ey(-117612948), true);
         int readLimit;
         // The read limit must be between 1 and 100 MB. The upper bound keeps the byte count below
         // int overflow: 100 * 1048576 = 104,857,600.
@@ -193,7 +193,7 @@ internal sealed partial class EditRunner
         }
         // 转换为 byte
         readLimit *= 1024 * 1024;
-        bool keepTime = Arguments.fv(ResourceStrings.ey(-117613456));
+        bool keepTime = Arguments.IsSwitchPresent(ResourceStrings.ey(-117613456));
         // One patcher is reused for every file. Prepare and Scan clear the previous file's state.
         LevelPatcher patcher = new LevelPatcher(Log);
         Log.WriteLine(ResourceStrings.ey(-117612843),new object[]{files.Length});
@@ -255,7 +255,7 @@ internal sealed partial class EditRunner
     private static ExitCode RestoreFiles(string[] files)
     {
         // 获取等级代码
-        string levelCode = Arguments.fy<string>(ResourceStrings.ey(-117613171), string.Empty, true);
+        string levelCode = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613171), string.Empty, true);
         // A valid level code is still required here and must parse as in change mode.
         if (string.IsNullOrEmpty(levelCode))
         {
@@ -277,7 +277,7 @@ internal sealed partial class EditRunner
             }
         }
         // 获取最多修改位置数
-        string value = Arguments.fy<string>(ResourceStrings.ey(-117613121), ResourceStrings.ey(-117612634), true);
+        string value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613121), ResourceStrings.ey(-117612634), true);
         int maxMatches;
         if (!int.TryParse(value, out maxMatches) || maxMatches < 1 || maxMatches > 10)
         {
@@ -285,7 +285,7 @@ internal sealed partial class EditRunner
             return ExitCode.InvalidArgument;
         }
         // 获取读取数据大小上限（MB）
-        value = Arguments.fy<string>(ResourceStrings.ey(-117613482), ResourceStrings.ey(-117612948), true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613482), ResourceStrings.ey(-117612948), true);
         int readLimit;
         if (!int.TryParse(value, out readLimit) || readLimit< 1 || readLimit >100)
         {
@@ -295,7 +295,7 @@ internal sealed partial class EditRunner
         // 转换为 byte
         readLimit *= 1024 * 1024;
         // Here keepTime accepts either of two option names, while change mode accepts only one.
-        bool keepTime = Arguments.fw(new string[] { ResourceStrings.ey(-117616373), ResourceStrings.ey(-117613456) });
+        bool keepTime = Arguments.IsAnySwitchPresent(new string[] { ResourceStrings.ey(-117616373), ResourceStrings.ey(-117613456) });
         // 循环处理每个视频流文件
         LevelPatcher patcher = new LevelPatcher(Log);
         Log.WriteLine(ResourceStrings.ey(-117612843),new object[]{files.Length});
