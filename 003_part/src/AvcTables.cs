@@ -51,7 +51,7 @@ namespace GalroVia.H264LevelEditor
         /// The bytes that stand right before profile_idc: an SPS NAL header (nal_unit_type 7 with
         /// nal_ref_idc 1 to 3) and an avcC record's configurationVersion 1.
         /// </summary>
-        internal static readonly byte[] ii = { 0x27, 0x47, 0x67, 0x01 };
+        internal static readonly byte[] ProfileMarkers = { 0x27, 0x47, 0x67, 0x01 };
 
         private static readonly Dictionary<AVCProfilesEnum, byte[][]> codes = new Dictionary<AVCProfilesEnum, byte[][]>();
 
@@ -67,7 +67,7 @@ namespace GalroVia.H264LevelEditor
         /// The profile's {profile_idc, constraint_set flags} pairs, the one with no flags first.
         /// Scan asks for them at every candidate byte, so they are built once.
         /// </summary>
-        internal static byte[][] ip(AVCProfilesEnum profile)
+        internal static byte[][] ProfileCodes(AVCProfilesEnum profile)
         {
             return codes[profile];
         }
@@ -98,7 +98,7 @@ namespace GalroVia.H264LevelEditor
         /// <summary>
         /// The level's name, e.g. "4.1" for level_idc 41.
         /// </summary>
-        internal static string iq(AVCLevelsEnum level)
+        internal static string LevelName(AVCLevelsEnum level)
         {
             return ((byte)level / 10) + "." + ((byte)level % 10);
         }

@@ -348,7 +348,7 @@ internal sealed partial class EditRunner
         {
             if (level != AVCLevelsEnum.Unknown)
             {
-                builder.Append(AvcTables.iq(level)).Append('|');
+                builder.Append(AvcTables.LevelName(level)).Append('|');
             }
         }
         // This drops the trailing separator, e.g. "a|b|" becomes "a|b". At least one level other

@@ -128,14 +128,14 @@ internal sealed class LevelPatcher
             for (int i=0;i<=endpos;++i)
             {
                 // 判断标识符
-                if (Array.IndexOf(AvcTables.ii, buf[i]) >= 0)
+                if (Array.IndexOf(AvcTables.ProfileMarkers, buf[i]) >= 0)
                 {
                     foreach (AVCProfilesEnum prof in Enum.GetValues(typeof(AVCProfilesEnum)))
                     {
                         if (prof != AVCProfilesEnum.Unknown)
                         {
                             // 检查 AVC 版本代码
-                            foreach (byte[] code in AvcTables.ip(prof))
+                            foreach (byte[] code in AvcTables.ProfileCodes(prof))
                             {
                                 if (buf[i + 1] == code[0] && buf[i + 2] == code[1])
                                 {
@@ -157,7 +157,7 @@ internal sealed class LevelPatcher
                                                 multipleLevels = true;
                                             }
                                         }
-                                        this.logger.WriteLine(ResourceStrings.ey(-117614096),new object[]{i+3,AvcTables.iq((AVCLevelsEnum)buf[i+3]), prof.ToString()});
+                                        this.logger.WriteLine(ResourceStrings.ey(-117614096),new object[]{i+3,AvcTables.LevelName((AVCLevelsEnum)buf[i+3]), prof.ToString()});
                                         // 添加偏移量到哈希表
                                         this.blocks.Add((long)(i + 1), this.Slice(buf, i + 1, 3));
                                         // 是否已达到限定数量
@@ -366,7 +366,7 @@ internal sealed class LevelPatcher
             {
                 File.SetLastWriteTime(this.fileName, lastmodified);
             }
-            this.logger.WriteLine(ResourceStrings.ey(-117613787),new object[]{AvcTables.iq(newLevel)});
+            this.logger.WriteLine(ResourceStrings.ey(-117613787),new object[]{AvcTables.LevelName(newLevel)});
             return true;
         }
         catch (Exception ex)
