@@ -39,7 +39,7 @@ internal sealed partial class EditRunner
     {
         string value;
         // 输出帮助信息
-        if (Arguments.Count() == 0 || Arguments.IsAnySwitchPresent(new string[] { ResourceStrings.ey(-117613094), ResourceStrings.ey(-117613115), ResourceStrings.ey(-117613072), ResourceStrings.ey(-117613061) }))
+        if (Arguments.Count() == 0 || Arguments.IsAnySwitchPresent(new string[] { ResourceStrings.GetString(-117613094), ResourceStrings.GetString(-117613115), ResourceStrings.GetString(-117613072), ResourceStrings.GetString(-117613061) }))
         {
             // Help mode returns before the log option is read, so help text only reaches the
             // console.
@@ -48,7 +48,7 @@ internal sealed partial class EditRunner
             return ExitCode.Success;
         }
         // 打开日志文件
-        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613086), string.Empty, true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613086), string.Empty, true);
         // The log is opened before LogVersion so the version header is also written to the log
         // file.
         if (!string.IsNullOrEmpty(value))
@@ -58,24 +58,24 @@ internal sealed partial class EditRunner
         LogVersion();
         // 检查无效参数
         string[] unknownArguments = Arguments.GetUnknownSwitches(new string[] {
-            ResourceStrings.ey(-117613094), ResourceStrings.ey(-117613115), ResourceStrings.ey(-117613072),
-            ResourceStrings.ey(-117613061), ResourceStrings.ey(-117613074), ResourceStrings.ey(-117613153),
-            ResourceStrings.ey(-117613171), ResourceStrings.ey(-117613086), ResourceStrings.ey(-117613121),
-            ResourceStrings.ey(-117613482), ResourceStrings.ey(-117613456), ResourceStrings.ey(-117616373) });
+            ResourceStrings.GetString(-117613094), ResourceStrings.GetString(-117613115), ResourceStrings.GetString(-117613072),
+            ResourceStrings.GetString(-117613061), ResourceStrings.GetString(-117613074), ResourceStrings.GetString(-117613153),
+            ResourceStrings.GetString(-117613171), ResourceStrings.GetString(-117613086), ResourceStrings.GetString(-117613121),
+            ResourceStrings.GetString(-117613482), ResourceStrings.GetString(-117613456), ResourceStrings.GetString(-117616373) });
         // This is a whitelist. Any option read later must also be listed here, or passing it is
         // rejected as unknown.
         if (unknownArguments.Length > 0)
         {
-            LogError(ResourceStrings.ey(-117613548) + string.Join(ResourceStrings.ey(-117613507), unknownArguments), new object[0]);
+            LogError(ResourceStrings.GetString(-117613548) + string.Join(ResourceStrings.GetString(-117613507), unknownArguments), new object[0]);
             LogLevels();
             return ExitCode.InvalidArgument;
         }
         // 获取操作类型
-        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613074), string.Empty, true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613074), string.Empty, true);
         ActionEnum action;
         if (string.IsNullOrEmpty(value))
         {
-            LogError(ResourceStrings.ey(-117613532), new object[0]);
+            LogError(ResourceStrings.GetString(-117613532), new object[0]);
             return ExitCode.MissingArgument;
         }
         else
@@ -92,16 +92,16 @@ internal sealed partial class EditRunner
             }
             catch (Exception)
             {
-                LogError(ResourceStrings.ey(-117613321), new object[] { value });
+                LogError(ResourceStrings.GetString(-117613321), new object[] { value });
                 LogLevels();
                 return ExitCode.InvalidArgument;
             }
         }
         // 获取输入流文件名
-        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613153), string.Empty, true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613153), string.Empty, true);
         if (string.IsNullOrEmpty(value))
         {
-            LogError(ResourceStrings.ey(-117613429), new object[0]);
+            LogError(ResourceStrings.GetString(-117613429), new object[0]);
             return ExitCode.MissingArgument;
         }
         // 处理文件名(文件名列表)
@@ -115,13 +115,13 @@ internal sealed partial class EditRunner
         {
             if (directory.IndexOfAny(new char[]{'*','?'})>=0)
             {
-                LogError(ResourceStrings.ey(-117612709),new object[]{directory});
+                LogError(ResourceStrings.GetString(-117612709),new object[]{directory});
                 return ExitCode.InvalidArgument;
             }
         }
         if (!System.IO.Directory.Exists(directory))
         {
-            LogError(ResourceStrings.ey(-117612699),new object[]{directory});
+            LogError(ResourceStrings.GetString(-117612699),new object[]{directory});
             return ExitCode.InvalidArgument;
         }
         // Only the top directory is searched. A pattern without wildcards matches that single file
@@ -129,7 +129,7 @@ internal sealed partial class EditRunner
         string[] files = System.IO.Directory.GetFiles(directory, pattern);
         if (files.Length == 0)
         {
-            LogError(ResourceStrings.ey(-117612800),new object[]{value});
+            LogError(ResourceStrings.GetString(-117612800),new object[]{value});
             return ExitCode.FileNotFound;
         }
         // Any action other than change goes to the restore branch.
@@ -147,11 +147,11 @@ internal sealed partial class EditRunner
     private static ExitCode ChangeFiles(string[] files)
     {
         // 获取等级代码
-        string levelCode = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613171), string.Empty, true);
+        string levelCode = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613171), string.Empty, true);
         AVCLevelsEnum level;
         if (string.IsNullOrEmpty(levelCode))
         {
-            LogError(ResourceStrings.ey(-117612587),new object[0]);
+            LogError(ResourceStrings.GetString(-117612587),new object[0]);
             return ExitCode.MissingArgument;
         }
         else
@@ -161,47 +161,47 @@ internal sealed partial class EditRunner
                 // The user's code is normalised by removing one resource string and prefixing
                 // another. The result must name an AVCLevelsEnum member, or a numeric value
                 // Enum.Parse accepts; otherwise the catch below reports it.
-                level = (AVCLevelsEnum)Enum.Parse(typeof(AVCLevelsEnum), ResourceStrings.ey(-117612567) + levelCode.Replace(ResourceStrings.ey(-117613897), string.Empty));
+                level = (AVCLevelsEnum)Enum.Parse(typeof(AVCLevelsEnum), ResourceStrings.GetString(-117612567) + levelCode.Replace(ResourceStrings.GetString(-117613897), string.Empty));
             }
             catch (Exception)
             {
-                LogError(ResourceStrings.ey(-117612655),new object[]{levelCode}
+                LogError(ResourceStrings.GetString(-117612655),new object[]{levelCode}
                 );
                 LogLevels();
                 return ExitCode.InvalidArgument;
             }
         }
         // 获取最多修改位置数
-        string value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613121), ResourceStrings.ey(-117612634), true);
+        string value = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613121), ResourceStrings.GetString(-117612634), true);
         int maxMatches;
         // The match limit must be between 1 and 10 inclusive. When the option is absent, a default
         // from the resource strings is used.
         if (!int.TryParse(value, out maxMatches) || maxMatches < 1 || maxMatches > 10)
         {
-            LogError(ResourceStrings.ey(-117612626),new object[]{value});
+            LogError(ResourceStrings.GetString(-117612626),new object[]{value});
             return ExitCode.InvalidArgument;
         }
         // 获取读取数据大小上限（MB）
-        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613482), ResourceStrings.ey(-117612948), true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613482), ResourceStrings.GetString(-117612948), true);
         int readLimit;
         // The read limit must be between 1 and 100 MB. The upper bound keeps the byte count below
         // int overflow: 100 * 1048576 = 104,857,600.
         if (!int.TryParse(value, out readLimit) || readLimit <1|| readLimit >100)
         {
-            LogError(ResourceStrings.ey(-117613036),new object[]{value});
+            LogError(ResourceStrings.GetString(-117613036),new object[]{value});
             return ExitCode.InvalidArgument;
         }
         // 转换为 byte
         readLimit *= 1024 * 1024;
-        bool keepTime = Arguments.IsSwitchPresent(ResourceStrings.ey(-117613456));
+        bool keepTime = Arguments.IsSwitchPresent(ResourceStrings.GetString(-117613456));
         // One patcher is reused for every file. Prepare and Scan clear the previous file's state.
         LevelPatcher patcher = new LevelPatcher(Log);
-        Log.WriteLine(ResourceStrings.ey(-117612843),new object[]{files.Length});
+        Log.WriteLine(ResourceStrings.GetString(-117612843),new object[]{files.Length});
         int failed = 0;
         foreach (string file in files)
         {
-            Log.WriteLine(ResourceStrings.ey(-117612851),new object[0]);
-            Log.WriteLine(ResourceStrings.ey(-117612809),new object[]{file});
+            Log.WriteLine(ResourceStrings.GetString(-117612851),new object[0]);
+            Log.WriteLine(ResourceStrings.GetString(-117612809),new object[]{file});
             if (!patcher.Prepare(file, readLimit, maxMatches))
             {
                 failed++;
@@ -214,7 +214,7 @@ internal sealed partial class EditRunner
                 // backup is kept.
                 if (patcher.HasBackup())// 已经修改过该视频流文件
                 {
-                    Log.LogInfo(ResourceStrings.ey(-117612912),new object[0]);
+                    Log.LogInfo(ResourceStrings.GetString(-117612912),new object[0]);
                     // 恢复为原始值
                     if (!patcher.RestoreFromBackup(keepTime))
                     {
@@ -238,13 +238,13 @@ internal sealed partial class EditRunner
                 }
             }
         }
-        Log.WriteLine(ResourceStrings.ey(-117612851),new object[0]);
-        Log.WriteLine(ResourceStrings.ey(-117616298),new object[0]);
-        Log.WriteLine(ResourceStrings.ey(-117616316),new object[]{files.Length}
+        Log.WriteLine(ResourceStrings.GetString(-117612851),new object[0]);
+        Log.WriteLine(ResourceStrings.GetString(-117616298),new object[0]);
+        Log.WriteLine(ResourceStrings.GetString(-117616316),new object[]{files.Length}
         );
-        Log.WriteLine(ResourceStrings.ey(-117616259),new object[]{files.Length - failed}
+        Log.WriteLine(ResourceStrings.GetString(-117616259),new object[]{files.Length - failed}
         );
-        Log.WriteLine(ResourceStrings.ey(-117616366),new object[]{failed}
+        Log.WriteLine(ResourceStrings.GetString(-117616366),new object[]{failed}
         );
         // A single failed file turns the whole run into ChangeFailed.
         return failed > 0 ? ExitCode.ChangeFailed : ExitCode.Success;
@@ -255,55 +255,55 @@ internal sealed partial class EditRunner
     private static ExitCode RestoreFiles(string[] files)
     {
         // 获取等级代码
-        string levelCode = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613171), string.Empty, true);
+        string levelCode = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613171), string.Empty, true);
         // A valid level code is still required here and must parse as in change mode.
         if (string.IsNullOrEmpty(levelCode))
         {
-            LogError(ResourceStrings.ey(-117612587),new object[0]);
+            LogError(ResourceStrings.GetString(-117612587),new object[0]);
             return ExitCode.MissingArgument;
         }
         else
         {
             try
             {
-                AVCLevelsEnum level = (AVCLevelsEnum)Enum.Parse(typeof(AVCLevelsEnum), ResourceStrings.ey(-117612567) + levelCode.Replace(ResourceStrings.ey(-117613897), string.Empty));
+                AVCLevelsEnum level = (AVCLevelsEnum)Enum.Parse(typeof(AVCLevelsEnum), ResourceStrings.GetString(-117612567) + levelCode.Replace(ResourceStrings.GetString(-117613897), string.Empty));
             }
             catch (Exception)
             {
-                LogError(ResourceStrings.ey(-117612655),new object[]{levelCode}
+                LogError(ResourceStrings.GetString(-117612655),new object[]{levelCode}
                 );
                 LogLevels();
                 return ExitCode.InvalidArgument;
             }
         }
         // 获取最多修改位置数
-        string value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613121), ResourceStrings.ey(-117612634), true);
+        string value = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613121), ResourceStrings.GetString(-117612634), true);
         int maxMatches;
         if (!int.TryParse(value, out maxMatches) || maxMatches < 1 || maxMatches > 10)
         {
-            LogError(ResourceStrings.ey(-117612626),new object[]{value});
+            LogError(ResourceStrings.GetString(-117612626),new object[]{value});
             return ExitCode.InvalidArgument;
         }
         // 获取读取数据大小上限（MB）
-        value = Arguments.GetSwitchValue<string>(ResourceStrings.ey(-117613482), ResourceStrings.ey(-117612948), true);
+        value = Arguments.GetSwitchValue<string>(ResourceStrings.GetString(-117613482), ResourceStrings.GetString(-117612948), true);
         int readLimit;
         if (!int.TryParse(value, out readLimit) || readLimit< 1 || readLimit >100)
         {
-            LogError(ResourceStrings.ey(-117613036),new object[]{value});
+            LogError(ResourceStrings.GetString(-117613036),new object[]{value});
             return ExitCode.InvalidArgument;
         }
         // 转换为 byte
         readLimit *= 1024 * 1024;
         // Here keepTime accepts either of two option names, while change mode accepts only one.
-        bool keepTime = Arguments.IsAnySwitchPresent(new string[] { ResourceStrings.ey(-117616373), ResourceStrings.ey(-117613456) });
+        bool keepTime = Arguments.IsAnySwitchPresent(new string[] { ResourceStrings.GetString(-117616373), ResourceStrings.GetString(-117613456) });
         // 循环处理每个视频流文件
         LevelPatcher patcher = new LevelPatcher(Log);
-        Log.WriteLine(ResourceStrings.ey(-117612843),new object[]{files.Length});
+        Log.WriteLine(ResourceStrings.GetString(-117612843),new object[]{files.Length});
         int failed = 0;
         foreach (string file in files)
         {
-            Log.WriteLine(ResourceStrings.ey(-117612851),new object[0]);
-            Log.WriteLine(ResourceStrings.ey(-117616330),new object[]{file});
+            Log.WriteLine(ResourceStrings.GetString(-117612851),new object[0]);
+            Log.WriteLine(ResourceStrings.GetString(-117616330),new object[]{file});
             if (!patcher.Prepare(file, readLimit, maxMatches))
             {
                 failed++;
@@ -319,25 +319,25 @@ internal sealed partial class EditRunner
             }
             else
             {
-                Log.LogError(ResourceStrings.ey(-117616176),new object[0]);
+                Log.LogError(ResourceStrings.GetString(-117616176),new object[0]);
                 failed++;
                 continue;
             }
         }
-        Log.WriteLine(ResourceStrings.ey(-117612851),new object[0]);
-        Log.WriteLine(ResourceStrings.ey(-117616298),new object[0]);
-        Log.WriteLine(ResourceStrings.ey(-117616316),new object[]{files.Length}
+        Log.WriteLine(ResourceStrings.GetString(-117612851),new object[0]);
+        Log.WriteLine(ResourceStrings.GetString(-117616298),new object[0]);
+        Log.WriteLine(ResourceStrings.GetString(-117616316),new object[]{files.Length}
         );
-        Log.WriteLine(ResourceStrings.ey(-117616132),new object[]{files.Length - failed}
+        Log.WriteLine(ResourceStrings.GetString(-117616132),new object[]{files.Length - failed}
         );
-        Log.WriteLine(ResourceStrings.ey(-117616366),new object[]{failed}
+        Log.WriteLine(ResourceStrings.GetString(-117616366),new object[]{failed}
         );
         return failed > 0 ? ExitCode.RestoreFailed : ExitCode.Success;
     }
     public static void LogVersion()
     {
         // Version.ToString(3) gives only major.minor.build, e.g. "1.2.3".
-        LogInfo(AppText.iy(),new object[]{GetCallingAssemblyName().Version.ToString(3), ResourceStrings.ey(-117616235), ResourceStrings.ey(-117616216)}
+        LogInfo(AppText.VersionText(),new object[]{GetCallingAssemblyName().Version.ToString(3), ResourceStrings.GetString(-117616235), ResourceStrings.GetString(-117616216)}
         );
         LogInfo(string.Empty,new object[0]);
     }
@@ -354,7 +354,7 @@ internal sealed partial class EditRunner
         // This drops the trailing separator, e.g. "a|b|" becomes "a|b". At least one level other
         // than Unknown must exist, or Length would be set to -1 and throw.
         builder.Length -= 1;
-        LogInfo(AppText.ja(), new object[]{ResourceStrings.ey(-117616235), ResourceStrings.ey(-117616216), builder}
+        LogInfo(AppText.LevelsText(), new object[]{ResourceStrings.GetString(-117616235), ResourceStrings.GetString(-117616216), builder}
         );
     }
     public static void LogInfo(string format, object[] args)

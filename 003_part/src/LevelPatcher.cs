@@ -75,17 +75,17 @@ internal sealed class LevelPatcher
             this.backupFileName = string.Empty;
             if (string.IsNullOrEmpty(path))
             {
-                this.logger.LogError(ResourceStrings.ey(-117614251),new object[0]);
+                this.logger.LogError(ResourceStrings.GetString(-117614251),new object[0]);
                 return false;
             }
             if (!File.Exists(path))
             {
-                this.logger.LogError(ResourceStrings.ey(-117614213), new object[] { path });
+                this.logger.LogError(ResourceStrings.GetString(-117614213), new object[] { path });
                 return false;
             }
             this.fileName = path;
             // Each video gets its own backup file: the video's full path plus a fixed suffix.
-            this.backupFileName = path + ResourceStrings.ey(-117614316);
+            this.backupFileName = path + ResourceStrings.GetString(-117614316);
             return true;
         }
         catch (Exception ex)
@@ -107,7 +107,7 @@ internal sealed class LevelPatcher
         {
             return false;
         }
-        this.logger.WriteLine(ResourceStrings.ey(-117614331), new object[] { this.readLimit,this.maxMatches });
+        this.logger.WriteLine(ResourceStrings.GetString(-117614331), new object[] { this.readLimit,this.maxMatches });
         FileStream fs = null;
         bool multipleLevels = false;
         try
@@ -157,7 +157,7 @@ internal sealed class LevelPatcher
                                                 multipleLevels = true;
                                             }
                                         }
-                                        this.logger.WriteLine(ResourceStrings.ey(-117614096),new object[]{i+3,AvcTables.LevelName((AVCLevelsEnum)buf[i+3]), prof.ToString()});
+                                        this.logger.WriteLine(ResourceStrings.GetString(-117614096),new object[]{i+3,AvcTables.LevelName((AVCLevelsEnum)buf[i+3]), prof.ToString()});
                                         // 添加偏移量到哈希表
                                         this.blocks.Add((long)(i + 1), this.Slice(buf, i + 1, 3));
                                         // 是否已达到限定数量
@@ -182,11 +182,11 @@ internal sealed class LevelPatcher
             fs.Close();
             fs = null;
             // 输出检查结果
-            this.logger.WriteLine(ResourceStrings.ey(-117614198), new object[0]);
+            this.logger.WriteLine(ResourceStrings.GetString(-117614198), new object[0]);
             // Blocks are cleared so nothing from a mixed-level file can be written.
             if (multipleLevels)
             {
-                this.logger.LogError(ResourceStrings.ey(-117614173), new object[0]);// 不允许有多个等级
+                this.logger.LogError(ResourceStrings.GetString(-117614173), new object[0]);// 不允许有多个等级
                 this.Reset();
                 return false;
             }
@@ -212,8 +212,8 @@ internal sealed class LevelPatcher
         // 没发现需要设置的码流
         if (this.blocks.Count == 0)
         {
-            this.logger.LogError(ResourceStrings.ey(-117614568),new object[0]);
-            this.logger.LogError(ResourceStrings.ey(-117614534),new object[0]);
+            this.logger.LogError(ResourceStrings.GetString(-117614568),new object[0]);
+            this.logger.LogError(ResourceStrings.GetString(-117614534),new object[0]);
         }
         return true;
     }
@@ -275,7 +275,7 @@ internal sealed class LevelPatcher
             {
                 // Each line holds an offset and its bytes. RestoreFromBackup expects exactly two
                 // '|'-separated fields.
-                writer.WriteLine(ResourceStrings.ey(-117614391), kvp.Key.ToString(ResourceStrings.ey(-117614341)), this.BytesToHex(kvp.Value));
+                writer.WriteLine(ResourceStrings.GetString(-117614391), kvp.Key.ToString(ResourceStrings.GetString(-117614341)), this.BytesToHex(kvp.Value));
             }
         }
         finally
@@ -285,7 +285,7 @@ internal sealed class LevelPatcher
                 writer.Dispose();
             }
         }
-        this.logger.WriteLine(ResourceStrings.ey(-117614366), new object[] { this.backupFileName });
+        this.logger.WriteLine(ResourceStrings.GetString(-117614366), new object[] { this.backupFileName });
         return true;
     }
     /// <summary>
@@ -297,18 +297,18 @@ internal sealed class LevelPatcher
         {
             if (string.IsNullOrEmpty(this.fileName))
             {
-                this.logger.LogError(ResourceStrings.ey(-117614461),new object[0]);
+                this.logger.LogError(ResourceStrings.GetString(-117614461),new object[0]);
                 return false;
             }
             if (!File.Exists(this.fileName))
             {
-                this.logger.LogError(ResourceStrings.ey(-117614213), new object[] { this.fileName });
+                this.logger.LogError(ResourceStrings.GetString(-117614213), new object[] { this.fileName });
                 return false;
             }
             // 检查等级值是否有效
             if (newLevel == AVCLevelsEnum.Unknown)
             {
-                this.logger.LogError(ResourceStrings.ey(-117614429),new object[0]);
+                this.logger.LogError(ResourceStrings.GetString(-117614429),new object[0]);
                 return false;
             }
             else
@@ -316,7 +316,7 @@ internal sealed class LevelPatcher
                 // 检查等级值是否修改
                 if (this.level == newLevel)
                 {
-                    this.logger.LogInfo(ResourceStrings.ey(-117613759),new object[0]);
+                    this.logger.LogInfo(ResourceStrings.GetString(-117613759),new object[0]);
                     return false;
                 }
             }
@@ -328,7 +328,7 @@ internal sealed class LevelPatcher
             // 首先生成偏移数据备份文件
             if (!this.SaveBackup())
             {
-                this.logger.WriteLine(ResourceStrings.ey(-117613797),new object[0]);
+                this.logger.WriteLine(ResourceStrings.GetString(-117613797),new object[0]);
                 return false;
             }
             // 修改数据
@@ -366,7 +366,7 @@ internal sealed class LevelPatcher
             {
                 File.SetLastWriteTime(this.fileName, lastmodified);
             }
-            this.logger.WriteLine(ResourceStrings.ey(-117613787),new object[]{AvcTables.LevelName(newLevel)});
+            this.logger.WriteLine(ResourceStrings.GetString(-117613787),new object[]{AvcTables.LevelName(newLevel)});
             return true;
         }
         catch (Exception ex)
@@ -384,12 +384,12 @@ internal sealed class LevelPatcher
         {
             if (!this.HasBackup())
             {
-                this.logger.LogError(ResourceStrings.ey(-117613619),new object[0]);
+                this.logger.LogError(ResourceStrings.GetString(-117613619),new object[0]);
                 return false;
             }
             if (!this.EnsureWritable())
             {
-                this.logger.LogError(ResourceStrings.ey(-117613671),new object[0]);
+                this.logger.LogError(ResourceStrings.GetString(-117613671),new object[0]);
                 return false;
             }
             // 加载偏移数据
@@ -403,15 +403,15 @@ internal sealed class LevelPatcher
                     string sline = sr.ReadLine();
                     string[] fields = sline.Split('|');
                     // 检查数据格式
-                    if (fields.Length != 2 || !fields[0].StartsWith(ResourceStrings.ey(-117613633)) || !fields[1].StartsWith(ResourceStrings.ey(-117613633)))
+                    if (fields.Length != 2 || !fields[0].StartsWith(ResourceStrings.GetString(-117613633)) || !fields[1].StartsWith(ResourceStrings.GetString(-117613633)))
                     {
                         // 无效的数据文件格式
                         this.ReportBadData(sline);
                         return false;
                     }
                     // 去掉标识符
-                    fields[0] = fields[0].ToLower().Replace(ResourceStrings.ey(-117613633),string.Empty);
-                    fields[1] = fields[1].ToLower().Replace(ResourceStrings.ey(-117613633),string.Empty);
+                    fields[0] = fields[0].ToLower().Replace(ResourceStrings.GetString(-117613633),string.Empty);
+                    fields[1] = fields[1].ToLower().Replace(ResourceStrings.GetString(-117613633),string.Empty);
                     // 转换为数组
                     byte[] bu = this.HexToBytes(fields[1]);
                     // 获取偏移值
@@ -458,10 +458,10 @@ internal sealed class LevelPatcher
             {
                 File.SetLastWriteTime(this.fileName, lastmodified);
             }
-            this.logger.WriteLine(ResourceStrings.ey(-117613658), new object[0]);
+            this.logger.WriteLine(ResourceStrings.GetString(-117613658), new object[0]);
             // 删除偏移数据
             File.Delete(this.backupFileName);
-            this.logger.WriteLine(ResourceStrings.ey(-117614008), new object[0]);
+            this.logger.WriteLine(ResourceStrings.GetString(-117614008), new object[0]);
             return true;
         }
         catch (Exception ex)
@@ -481,7 +481,7 @@ internal sealed class LevelPatcher
         // Main's STAThread applies here.
         while ((fa & FileAttributes.ReadOnly) == FileAttributes.ReadOnly)
         {
-            DialogResult dr = MessageBox.Show(AppText.iz(), ResourceStrings.ey(-117613982), MessageBoxButtons.YesNo, MessageBoxIcon.Question);
+            DialogResult dr = MessageBox.Show(AppText.RemoveReadOnlyQuestion(), ResourceStrings.GetString(-117613982), MessageBoxButtons.YesNo, MessageBoxIcon.Question);
             if (dr == DialogResult.Yes)
             {
                 File.SetAttributes(this.fileName, fa & ~FileAttributes.ReadOnly);// 移除只读属性
@@ -499,7 +499,7 @@ internal sealed class LevelPatcher
     /// </summary>
     private void ReportBadData(string line)
     {
-        this.logger.LogError(ResourceStrings.ey(-117614054), new object[] { Environment.NewLine, line });
+        this.logger.LogError(ResourceStrings.GetString(-117614054), new object[] { Environment.NewLine, line });
     }
     /// <summary>
     /// 从数组的指定位置复制指定长度的数据
@@ -509,7 +509,7 @@ internal sealed class LevelPatcher
         // Scan never triggers this, since i + 1 + 3 is at most the byte count.
         if (offset + length > source.Length)
         {
-            throw new ArgumentException(ResourceStrings.ey(-117613851));
+            throw new ArgumentException(ResourceStrings.GetString(-117613851));
         }
         byte[] result = new byte[length - 1 + 1];
         Array.Copy(source, offset, result, 0, length);
@@ -544,7 +544,7 @@ internal sealed class LevelPatcher
         {
             // Round-tripping with HexToBytes requires this format to yield exactly two hex digits
             // per byte.
-            builder.Append(data[index].ToString(ResourceStrings.ey(-117614341)));
+            builder.Append(data[index].ToString(ResourceStrings.GetString(-117614341)));
         }
         return builder.ToString();
     }

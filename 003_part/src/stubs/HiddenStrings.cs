@@ -1,31 +1,31 @@
 // STAND-IN: the program's hidden strings. The real texts are kept from the reader in a string table
-// looked up by number, and by the project's rule none is decoded or written out here. ey returns its
-// key as text, so an option's name is its key (e.g. "-117613074"); each AppText member returns its
-// own name and one placeholder for each argument that its caller passes.
+// looked up by number, and by the project's rule none is decoded or written out here. GetString
+// returns its key as text, so an option's name is its key (e.g. "-117613074"); each AppText member
+// returns its own name and one placeholder for each argument that its caller passes.
 namespace GalroVia.H264LevelEditor
 {
     internal static class AppText
     {
-        internal static string iy()
+        internal static string VersionText()
         {
-            return "iy {0} {1} {2}";
+            return "VersionText {0} {1} {2}";
         }
 
-        internal static string ja()
+        internal static string LevelsText()
         {
-            return "ja {0} {1} {2}";
+            return "LevelsText {0} {1} {2}";
         }
 
-        internal static string iz()
+        internal static string RemoveReadOnlyQuestion()
         {
-            return "iz";
+            return "RemoveReadOnlyQuestion";
         }
     }
 }
 
 internal static partial class ResourceStrings
 {
-    internal static string ey(int key)
+    internal static string GetString(int key)
     {
         return key.ToString();
     }
