@@ -1,7 +1,7 @@
 using System;
 
 [global::System.ComponentModel.EditorBrowsable(global::System.ComponentModel.EditorBrowsableState.Never)]
-[ScopeMarker]
+[global::Microsoft.VisualBasic.CompilerServices.StandardModule]
 [global::System.Diagnostics.DebuggerNonUserCode]
 internal sealed class ErrorHandler
 {
