@@ -266,7 +266,7 @@ internal sealed partial class EditRunner
         {
             try
             {
-                AVCLevelsEnum level = (AVCLevelsEnum)Enum.Parse(typeof(AVCLevelsEnum), ResourceStrings.GetString(-117612567) + levelCode.Replace(ResourceStrings.GetString(-117613897), string.Empty));
+                Enum.Parse(typeof(AVCLevelsEnum), ResourceStrings.GetString(-117612567) + levelCode.Replace(ResourceStrings.GetString(-117613897), string.Empty));
             }
             catch (Exception)
             {
@@ -372,8 +372,7 @@ internal sealed partial class EditRunner
     {
         // GetCallingAssembly returns the assembly of whoever called this method; every shown
         // caller is in this class.
-        System.Reflection.Assembly assembly = System.Reflection.Assembly.GetCallingAssembly();
-        return assembly.GetName();
+        return System.Reflection.Assembly.GetCallingAssembly().GetName();
     }
 }
 

@@ -116,7 +116,7 @@ internal sealed class LevelPatcher
             fs = new FileStream(this.fileName, FileMode.Open, FileAccess.Read, FileShare.Read);
             // 确定需要读取的数据长度
             int getbytes = (int)Math.Min(this.readLimit, fs.Length);
-            byte[] buf = new byte[getbytes - 1 + 1];
+            byte[] buf = new byte[getbytes];
             // 读取文件的头部分
             fs.Seek(0L, SeekOrigin.Begin);
             // Read may return fewer bytes than requested, so endpos is based on the count actually
@@ -159,7 +159,7 @@ internal sealed class LevelPatcher
                                         }
                                         this.logger.WriteLine(ResourceStrings.GetString(-117614096),new object[]{i+3,AvcTables.LevelName((AVCLevelsEnum)buf[i+3]), prof.ToString()});
                                         // 添加偏移量到哈希表
-                                        this.blocks.Add((long)(i + 1), this.Slice(buf, i + 1, 3));
+                                        this.blocks.Add(i + 1, this.Slice(buf, i + 1, 3));
                                         // 是否已达到限定数量
                                         if (this.blocks.Count >= this.maxMatches)
                                         {
@@ -511,7 +511,7 @@ internal sealed class LevelPatcher
         {
             throw new ArgumentException(ResourceStrings.GetString(-117613851));
         }
-        byte[] result = new byte[length - 1 + 1];
+        byte[] result = new byte[length];
         Array.Copy(source, offset, result, 0, length);
         return result;
     }
@@ -527,7 +527,7 @@ internal sealed class LevelPatcher
         {
             return null;
         }
-        byte[] result = new byte[length / 2 - 1 + 1];
+        byte[] result = new byte[length / 2];
         for (int index = 0; index <= length - 1; index+=2)
         {
             result[index / 2] = Convert.ToByte(hex.Substring(index, 2), 16);
