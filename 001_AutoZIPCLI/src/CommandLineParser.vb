@@ -18,7 +18,7 @@ Public Class CommandLineParser
             Dim Count As Integer = Params.GetLength(0) - 1
 
             For i As Integer = 0 To Count
-                Dim parameter As String = Params.GetValue(i).ToString()
+                Dim parameter As String = Params(i)
 
                 ' New style is "/switch" Or "-switch" Or "--switch", read then till first following whitespace
                 If IsSwitch(parameter) Then
@@ -32,7 +32,7 @@ Public Class CommandLineParser
                         value = Nothing
                     Else
                         i += 1
-                        value = Params.GetValue(i).ToString()
+                        value = Params(i)
                     End If
 
                     ' In case-insensitive mode keys are stored lowercased, and every lookup

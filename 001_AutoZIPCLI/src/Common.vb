@@ -79,8 +79,7 @@ Module Common
             ' Resource names get the root namespace prefix "AutoZIP_CLI.", so callers pass only
             ' the file name, e.g. "usage.txt".
             fr = New IO.StreamReader(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("AutoZIP_CLI." & name))
-            Dim s As String = String.Format(fr.ReadToEnd, format)
-            Return s
+            Return String.Format(fr.ReadToEnd, format)
         Catch ex As Exception
             ' On any failure the error is reported and an empty string is returned, so a mail
             ' built from it has an empty subject and body.

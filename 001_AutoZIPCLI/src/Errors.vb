@@ -11,7 +11,7 @@ Public Class Errors
 
         Common.LOG.LogError("{0}", Message)
 
-        Environment.[Exit](255)
+        Environment.Exit(255)
     End Sub
 
     Public Shared Sub ErrorMessage(ByVal Format As String, ByVal ParamArray args() As Object)
@@ -48,7 +48,7 @@ Public Class Errors
         Do
             sb.Append(vbCrLf)
             sb.Append("--------------------------------------------------" + vbCrLf)
-            sb.AppendFormat("Error: {0}{1}", ex.[GetType]().ToString(), vbCrLf)
+            sb.AppendFormat("Error: {0}{1}", ex.GetType().ToString(), vbCrLf)
             sb.AppendFormat("Message: {0}{1}", ex.Message, vbCrLf)
             If patcher Is Nothing Then
                 ' The arguments are swapped on purpose: {1} is the line break, so the trace starts

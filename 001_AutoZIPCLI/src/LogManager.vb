@@ -10,13 +10,11 @@ Public Class LogManager
     Private _errorCache As StringBuilder = New StringBuilder()
 
     Public Function GetAllWarnings() As String
-        Dim ret As String = _warningCache.ToString()
-        Return ret
+        Return _warningCache.ToString()
     End Function
 
     Public Function GetAllErrors() As String
-        Dim ret As String = _errorCache.ToString()
-        Return ret
+        Return _errorCache.ToString()
     End Function
 
     Public Sub ClearWarnings()
