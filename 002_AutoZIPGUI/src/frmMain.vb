@@ -14,12 +14,12 @@ Partial Friend Class frmMain
         Try
             InitializeComponent()
         Catch se As Security.SecurityException
-            MsgBox("Errore di protezione." & Chr(13) & Chr(10) & "Il programma non può essere eseguito da una connessione " & _
-                    "di rete." & Chr(13) & Chr(10) & "Modificare le opzioni di sicurezza del Framework.NET oppure " & _
-                    "eseguire il programma da un disco locale." & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "Messaggio di errore: " & _
+            MsgBox("Errore di protezione." & vbCrLf & "Il programma non può essere eseguito da una connessione " & _
+                    "di rete." & vbCrLf & "Modificare le opzioni di sicurezza del Framework.NET oppure " & _
+                    "eseguire il programma da un disco locale." & vbCrLf & vbCrLf & "Messaggio di errore: " & _
                     se.Message, MsgBoxStyle.Critical)
         Catch ex As Exception
-            MsgBox("Errore :" & Chr(13) & Chr(10) & ex.Message, MsgBoxStyle.Critical)
+            MsgBox("Errore :" & vbCrLf & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
